@@ -140,10 +140,9 @@ namespace ePad_VisionDemo
 				catch (ePadException)
 				{
 					MessageBox.Show("ePad-vision device open failed.", msgCaption, MessageBoxButtons.OK, MessageBoxIcon.Hand);
+					return;
 				}
 
-				// Execution continues after a failed open, so the calls below run against a device
-				// that may not be open.
 				vis.ScreenSaver.Stop();
 
 				vis.SignaturePad.EnableBackgroundImage = false;
@@ -785,7 +784,7 @@ namespace ePad_VisionDemo
 					}
 				}
 				else
-					return errRet;
+					return 0;
 				Win32.ResetEvent(m_hWidgetFeedback);
 			}
 			while (!done);
