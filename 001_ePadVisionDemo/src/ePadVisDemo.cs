@@ -286,6 +286,8 @@ namespace ePad_VisionDemo
 						else
 							screen5(0, null);
 					}
+					else if ( boolResp )
+						screen5(0, null);
 				}
 
 				else

@@ -169,6 +169,11 @@ public class DemoTests
 		Shown("widget 4 Button \"Agree\"", Cancelled, "tap 2", "pad: closed");
 		Assert.False(demo.Status);
 
+		Run("tap 5\ntap 2\n", closeAt: "widget 15 Button \"Proceed\"");
+
+		Shown("widget 15 Button \"Proceed\"", Cancelled, "tap 2", "pad: closed");
+		Assert.False(demo.Status);
+
 		// On the first screen the cancelled text's OK (2) is also a radio there, so the pad's user
 		// cannot be scripted past it: a second close event ends its wait.
 		Run("", closeAt: "widget 5 Button \"OK\"", look: lines =>
