@@ -239,8 +239,6 @@ namespace Interlink.ePad.ePadVision
 	public class SignaturePad
 	{
 		readonly ePadVision pad;
-		LCDColor background;
-		bool image, customImage;
 		internal InkRegion ink;
 		internal int inked;
 
@@ -251,25 +249,17 @@ namespace Interlink.ePad.ePadVision
 
 		public LCDColor BackgroundColor
 		{
-			get { pad.Check(); return background; }
-			set
-			{
-				pad.Check();
-				background = value;
-				Pad.Show("background colour " + value.Red + "," + value.Green + "," + value.Blue);
-			}
+			set { pad.Check(); Pad.Show("background colour " + value.Red + "," + value.Green + "," + value.Blue); }
 		}
 
 		public bool EnableBackgroundImage
 		{
-			get { pad.Check(); return image; }
-			set { pad.Check(); image = value; Pad.Show("background image " + (value ? "on" : "off")); }
+			set { pad.Check(); Pad.Show("background image " + (value ? "on" : "off")); }
 		}
 
 		public bool EnableCustomizedBackgroundImage
 		{
-			get { pad.Check(); return customImage; }
-			set { pad.Check(); customImage = value; Pad.Show("custom background image " + (value ? "on" : "off")); }
+			set { pad.Check(); Pad.Show("custom background image " + (value ? "on" : "off")); }
 		}
 
 		public InkRegion InkRegion
