@@ -136,12 +136,14 @@ Public Class Form1
         Dim Y As Long
         Dim myPen As Pen
 
-        myPen = New Pen(Color.Black, 1)
+        myPen = Pens.Black
         X = CLng((Me.picSignature.Width * (xAxis - g_xMin)) / (g_xMax - g_xMin))
         Y = CLng((Me.picSignature.Height * (yAxis - g_yMin)) / (g_yMax - g_yMin))
 
         If X > Me.picSignature.Width OrElse X < 0 Then
-            MessageBox.Show("problem")
+            ' A point outside the picture box is dropped, as on the ActiveX path.
+            Trace.WriteLine("SignatureDataHandler: X value is not within range")
+            Exit Sub
         End If
         If pressure <> 0 Then
             ' this is what happens when the pen is down
@@ -174,7 +176,7 @@ Public Class Form1
         Dim myPen As Pen
         Dim xyValid As Boolean = True
 
-        myPen = New Pen(Color.Black, 1)
+        myPen = Pens.Black
         ' This maps pad coordinates onto picture box pixels. With width 239, range 0..2000 and
         ' abs_x 1000, X = 239*1000/2000 = 119.5, which CLng rounds to even, giving 120. g_xMax
         ' must differ from g_xMin and g_yMax from g_yMin, or the Double division yields infinity
@@ -235,13 +237,13 @@ Public Class Form1
         If xRange * yRange <> 0 Then
             ' The picture box takes half the form's outer width; CInt rounds halves to even.
             Me.picSignature.Width = CInt(Me.Width / 2)
-            ' This keeps the pad's aspect ratio, but Convert.ToInt16 rounds the inch values to
-            ' whole numbers first. For width 358 on a 5.2 by 3.1 inch pad, 358*3.1 = 1109.8
-            ' becomes 1110, divided by 5 gives 222. An xRange below 0.5 rounds to zero here, which
-            ' the check above does not catch, and CInt then throws.
-            Me.picSignature.Height = CInt(Convert.ToInt16(Me.picSignature.Width * yRange) / Convert.ToInt16(xRange))
+            ' This keeps the pad's aspect ratio: for width 358 on a 5.2 by 3.1 inch pad,
+            ' 358*3.1/5.2 = 213.4 gives 213.
+            Me.picSignature.Height = CInt(Me.picSignature.Width * yRange / xRange)
             If g_PicGraphics IsNot Nothing Then
                 g_PicGraphics.Dispose()
+                imgraph.Dispose()
+                g_bmp.Dispose()
                 If picSignature.Image IsNot Nothing Then
                     picSignature.Image.Dispose()
                 End If
@@ -318,7 +320,7 @@ Public Class Form1
                         g_ePadVision = vis
                     End If
 
-                    vis.Open(0)
+                    vis.Open(dx)
                     g_xMin = vis.SignatureDataRange.XRange.Min
                     g_xMax = vis.SignatureDataRange.XRange.Max
                     g_yMin = vis.SignatureDataRange.YRange.Min

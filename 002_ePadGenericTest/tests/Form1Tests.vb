@@ -127,7 +127,7 @@ Public Class Form1Tests
         Assert.Equal("---", form.cmdOpenDevice.Text)
         Dim width As Integer = CInt(form.Width / 2)
         Assert.Equal(width, form.picSignature.Width)
-        Assert.Equal(CInt(Convert.ToInt16(width * 3.1) / 5), form.picSignature.Height)
+        Assert.Equal(CInt(width * 3.1 / 5.2), form.picSignature.Height)
     End Sub
 
     <Theory>
