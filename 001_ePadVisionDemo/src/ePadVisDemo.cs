@@ -232,72 +232,78 @@ namespace ePad_VisionDemo
 				}
 
 
-				// screen1 returns the ID of the last selected radio button: 2 continue
-				// electronically, 3 opt out, 4 PIN entry, or 0 when the close event fired.
-				int response=screen1();
-				bool boolResp=true;
+				try
+				{
+					// screen1 returns the ID of the last selected radio button: 2 continue
+					// electronically, 3 opt out, 4 PIN entry, or 0 when the close event fired.
+					int response=screen1();
+					bool boolResp=true;
 
-				if ( response == 2 || response == 4)
-				{ //User did not opt out
-					bool UsePinPad = false;
+					if ( response == 2 || response == 4)
+					{ //User did not opt out
+						bool UsePinPad = false;
 
-					if ( response == 4 )
-					{
-						string pin;
-						boolResp = PinPadScreen( out pin );
-						if ( !boolResp )
-						{  //PinPad problem with operation or timeout
-							// A failed PIN entry shows the error text (2) and ends the flow; on
-							// success the PIN is shown for verification (3).
-							screen5(2, null);
-							boolResp = false;
-						}
-						else
-							screen5( 3, pin );
-
-						// Tells screen2 that screen5 already cleared the widgets, so it must not
-						// clear and wait again.
-						UsePinPad = true;
-
-					}
-
-					if ( boolResp && screen2( UsePinPad ) )
-					{
-						if( screen3a() )
+						if ( response == 4 )
 						{
-							int ret = screen3();
-							// screen3 returns 1 only for an accept; 0 is a decline or close and
-							// gets the cancelled message, while any other value skips the closing
-							// screen.
-							if (ret > 0)
+							string pin;
+							boolResp = PinPadScreen( out pin );
+							if ( !boolResp )
+							{  //PinPad problem with operation or timeout
+								// A failed PIN entry shows the error text (2) and ends the flow; on
+								// success the PIN is shown for verification (3).
+								screen5(2, null);
+								boolResp = false;
+							}
+							else
+								screen5( 3, pin );
+
+							// Tells screen2 that screen5 already cleared the widgets, so it must not
+							// clear and wait again.
+							UsePinPad = true;
+
+						}
+
+						if ( boolResp && screen2( UsePinPad ) )
+						{
+							if( screen3a() )
 							{
-								if (screen4())
-								{	// we've done, take the appropriate action
-									screen5(1, null);
-									bRet = true;
+								int ret = screen3();
+								// screen3 returns 1 only for an accept; 0 is a decline or close and
+								// gets the cancelled message, while any other value skips the closing
+								// screen.
+								if (ret > 0)
+								{
+									if (screen4())
+									{	// we've done, take the appropriate action
+										screen5(1, null);
+										bRet = true;
+									}
+									else
+										screen5(0, null);
 								}
-								else
+								else if (ret == 0)
+									// declined
 									screen5(0, null);
 							}
-							else if (ret == 0)
-								// declined
+							else
 								screen5(0, null);
 						}
-						else
+						else if ( boolResp )
 							screen5(0, null);
 					}
-					else if ( boolResp )
+
+					else
 						screen5(0, null);
 				}
+				finally
+				{
+					vis.Close();
+					Status = bRet;
 
-				else
-					screen5(0, null);
-
-				vis.Close();
-
-				// Signals waiters that the device session is over; only reached when a device was
-				// present.
-				Win32.SetEvent(m_DoneEvent);
+					// Signals waiters that the device session is over, also when a screen throws; only
+					// reached when a device was opened.
+					Win32.SetEvent(m_DoneEvent);
+				}
 			}
 			//no ePad-vision Device found
 			else

@@ -74,8 +74,8 @@ public class DemoTests
 			watcher.Dispose();
 			Console.SetError(error);
 			Console.SetOut(stdout);
+			pad = lines.ToString();
 		}
-		pad = lines.ToString();
 		return output.ToString();
 	}
 
@@ -185,6 +185,17 @@ public class DemoTests
 		Shown("widget 5 Button \"OK\"", Cancelled, "pad: closed");
 		Assert.DoesNotContain("widget 11", pad);
 		Assert.False(demo.Status);
+	}
+
+	[Fact]
+	public void AScreenThatThrowsStillClosesThePadAndSignalsDone()
+	{
+		Assert.Throws<NullReferenceException>(() => Run("tap 5\ntap 13\ntap 15\n", agree: null));
+		foreach (Form form in Application.OpenForms.Cast<Form>().ToArray())
+			form.Close();
+
+		Shown("tap 15", "pad: closed");
+		Assert.Equal(0, Win32.MsgWaitForMultipleObjects(1, new[] { demo.m_DoneEvent }, false, Win32.INFINITE, 0x4FF));
 	}
 
 	[Theory]
