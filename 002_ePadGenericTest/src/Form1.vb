@@ -140,9 +140,9 @@ Public Class Form1
         X = CLng((Me.picSignature.Width * (xAxis - g_xMin)) / (g_xMax - g_xMin))
         Y = CLng((Me.picSignature.Height * (yAxis - g_yMin)) / (g_yMax - g_yMin))
 
-        If X > Me.picSignature.Width OrElse X < 0 Then
+        If X > Me.picSignature.Width OrElse X < 0 OrElse Y > Me.picSignature.Height OrElse Y < 0 Then
             ' A point outside the picture box is dropped, as on the ActiveX path.
-            Trace.WriteLine("SignatureDataHandler: X value is not within range")
+            Trace.WriteLine("SignatureDataHandler: point is not within range")
             Exit Sub
         End If
         If pressure <> 0 Then
