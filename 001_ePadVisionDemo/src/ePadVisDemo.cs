@@ -499,7 +499,7 @@ namespace ePad_VisionDemo
 			epadWidget1.Top = 210;
 			epadWidget1.Width = 90;
 			epadWidget1.Height = 60;
-			epadWidget1.GroupID = (byte) 2;
+			epadWidget1.GroupID = 2;
 
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(epadWidget1);
@@ -660,7 +660,7 @@ namespace ePad_VisionDemo
 			vis.Widgets.CreateWidget(textWidget);
 
 			/* wait for the widget to be created */
-			if ( WaitForWidgetEvent(textWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED, EventCode.EVENT_WIDGET_ERROR) == 2)
+			if ( WaitForWidgetEvent(textWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED, EventCode.EVENT_WIDGET_ERROR) == 2)
 				throw new ePadException(unchecked((HERROR)0x80000400));
 
 
@@ -867,7 +867,7 @@ namespace ePad_VisionDemo
 			
 			vis.Widgets.CreateWidget(promptWidget);
 			
-			if ( WaitForWidgetEvent(promptWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED, EventCode.EVENT_WIDGET_ERROR) == 2)						
+			if ( WaitForWidgetEvent(promptWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED, EventCode.EVENT_WIDGET_ERROR) == 2)						
 				throw new ePadException(unchecked((HERROR)0x80000400));
 
 			WidgetInfo epadWidget2  = new WidgetInfo();
@@ -961,7 +961,7 @@ namespace ePad_VisionDemo
 							eventData fnc;
 
 							fnc = (eventData) eventQ.Dequeue();
-							if (fnc.m_wid == okWidget.WidgetID && fnc.m_ecode == ((EventCode )EventCode.EVENT_BUTTON_ACCEPTED) )
+							if (fnc.m_wid == okWidget.WidgetID && fnc.m_ecode == EventCode.EVENT_BUTTON_ACCEPTED)
 							{
 								done = true; 
 								break;
@@ -972,7 +972,7 @@ namespace ePad_VisionDemo
 								{
 									m_WaitingForWidgetEvent = true;
 									vis.Widgets.DeleteWidget(16);
-									if ( !WaitForWidgetEvent( 16, (EventCode)EventCode.EVENT_BUTTON_DELETED))						
+									if ( !WaitForWidgetEvent( 16, EventCode.EVENT_BUTTON_DELETED))						
 										throw new ePadException(unchecked((HERROR)0x80000400));
 
 									setCBGImageButton.WidgetID = 0;
@@ -1013,7 +1013,7 @@ namespace ePad_VisionDemo
 				m_WaitingForWidgetEvent = true;
 				vis.Widgets.CreateWidget(setCBGImageButton);
 				// The wait also ends on EVENT_WIDGET_NOT_FOUND, and the result is not checked.
-				WaitForWidgetEvent(setCBGImageButton.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED, (EventCode)EventCode.EVENT_WIDGET_NOT_FOUND);
+				WaitForWidgetEvent(setCBGImageButton.WidgetID, EventCode.EVENT_TEXT_ACCEPTED, EventCode.EVENT_WIDGET_NOT_FOUND);
 			} // While Loop
 
 			rv = true;
@@ -1088,7 +1088,7 @@ namespace ePad_VisionDemo
 			vis.Widgets.CreateWidget(compliWidget);
 
 			/* wait for the widget to be created */
-			WaitForWidgetEvent(compliWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(compliWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
  			// make buttons					
 
@@ -1117,7 +1117,7 @@ namespace ePad_VisionDemo
 
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(acceptWidget);
-			WaitForWidgetEvent(acceptWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(acceptWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
 			declineWidget.BgColor.Red	= 0;
 			declineWidget.BgColor.Green	= 255;
@@ -1140,7 +1140,7 @@ namespace ePad_VisionDemo
 			
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(declineWidget);
-			WaitForWidgetEvent(declineWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(declineWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
 			accept = 0;
 			myret = 0;
@@ -1210,7 +1210,7 @@ namespace ePad_VisionDemo
 			vis.SignaturePad.InkRegion = inkRegion;
 
 			// delay
-			Thread	.Sleep(500);
+			Thread.Sleep(500);
 
 			LCDColor inktxtColor;
 			inktxtColor.Red = 184;
@@ -1246,7 +1246,7 @@ namespace ePad_VisionDemo
 
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(textWidget);
-			WaitForWidgetEvent(textWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(textWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
 			// make buttons
 
@@ -1276,7 +1276,7 @@ namespace ePad_VisionDemo
 
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(clearWidget);
-			WaitForWidgetEvent(clearWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(clearWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
 
 			// cancel button
@@ -1301,7 +1301,7 @@ namespace ePad_VisionDemo
 
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(cancelWidget);
-			WaitForWidgetEvent(cancelWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(cancelWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
 			// create ok button
 			okWidget.BgColor.Red   = 0;
@@ -1325,7 +1325,7 @@ namespace ePad_VisionDemo
 
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(okWidget);
-			WaitForWidgetEvent(okWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(okWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
 			clear = 0;
 			cancel = 0;
@@ -1429,7 +1429,7 @@ namespace ePad_VisionDemo
 			vis.SignaturePad.InkRegion = inkRegion;
 
 			// delay
-			Thread	.Sleep(500);
+			Thread.Sleep(500);
 
 			vis.SignaturePad.EnableBackgroundImage = false;
 
@@ -1469,7 +1469,7 @@ namespace ePad_VisionDemo
 
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(textWidget);
-			WaitForWidgetEvent(textWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(textWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
 			// create screen buttons
 			WidgetInfo okWidget = new WidgetInfo();
@@ -1495,7 +1495,7 @@ namespace ePad_VisionDemo
 
 			m_WaitingForWidgetEvent = true;
 			vis.Widgets.CreateWidget(okWidget);
-			WaitForWidgetEvent(okWidget.WidgetID, (EventCode)EventCode.EVENT_TEXT_ACCEPTED);
+			WaitForWidgetEvent(okWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
 			bool done = false;
 
