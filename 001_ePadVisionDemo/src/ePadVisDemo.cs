@@ -616,11 +616,11 @@ namespace ePad_VisionDemo
 		
 		private int screen1()
 		{
-			string disagree = "In this transaction, you have the option to capture your signature electronically or opt-out. Please make your selection below.";
+			string introtxt = "In this transaction, you have the option to capture your signature electronically or opt-out. Please make your selection below.";
 			string pintxt = "Entering pin number";
 			string optintxt= "Continue with signing process electronically";
 			string optouttxt= "Opt-out";
-			int errRet;
+			int selection;
 
 			// disable ink trails
 			InkRegion inkRegion = vis.SignaturePad.InkRegion;
@@ -641,7 +641,7 @@ namespace ePad_VisionDemo
 			// text screen, opt-out selection display
 			WidgetInfo textWidget = new WidgetInfo();
 			textWidget.BgColor = bgColor;
-			textWidget.Text = disagree;
+			textWidget.Text = introtxt;
 			textWidget.WidgetID = 1;
 			textWidget.WidgetType = WidgetType.Text;
 			textWidget.FontID = 7;
@@ -766,7 +766,7 @@ namespace ePad_VisionDemo
 
 			// When OK is pressed without any radio selection, electronic signing (ID 2) is
 			// assumed.
-			errRet = 2;  //Assume signing electronically was selected
+			selection = 2;  //Assume signing electronically was selected
 			do
 			{
 				m_WaitingForWidgetEvent = true;
@@ -786,7 +786,7 @@ namespace ePad_VisionDemo
 						{
 							// Any radio event records its widget ID, so the last radio pressed
 							// before OK decides the result.
-							errRet = fnc.m_wid;
+							selection = fnc.m_wid;
 						}
 	
 					}
@@ -797,7 +797,7 @@ namespace ePad_VisionDemo
 			}
 			while (!done);
 
-			return errRet;
+			return selection;
 		}
 
 		private bool screen2( bool bPinPad )
@@ -826,13 +826,13 @@ namespace ePad_VisionDemo
 
 			// WidgetID 0 means the reminder text (ID 16) is not shown; it becomes 16 once the
 			// reminder is created.
-			WidgetInfo setCBGImageButton = new WidgetInfo();
-			setCBGImageButton.WidgetID = 0;
+			WidgetInfo reminderWidget = new WidgetInfo();
+			reminderWidget.WidgetID = 0;
 
 			// disable ink trails
 			InkRegion inkRegion = vis.SignaturePad.InkRegion;
 			inkRegion.Enabled = false;
-			byte inkabled = 0;
+			byte reviewCode = 0;
 			vis.SignaturePad.InkRegion = inkRegion;
 
 			// choose the appropriate option
@@ -968,16 +968,16 @@ namespace ePad_VisionDemo
 							}
 							else if (fnc.m_wid == epadWidget2.WidgetID)
 							{
-								if ( setCBGImageButton.WidgetID > 0 )
+								if ( reminderWidget.WidgetID > 0 )
 								{
 									m_WaitingForWidgetEvent = true;
 									vis.Widgets.DeleteWidget(16);
 									if ( !WaitForWidgetEvent( 16, EventCode.EVENT_BUTTON_DELETED))						
 										throw new ePadException(unchecked((HERROR)0x80000400));
 
-									setCBGImageButton.WidgetID = 0;
+									reminderWidget.WidgetID = 0;
 								}
-								inkabled = (byte)fnc.m_ecode;
+								reviewCode = (byte)fnc.m_ecode;
 							}
 						}
 					}
@@ -990,30 +990,30 @@ namespace ePad_VisionDemo
 				// Proceed succeeds only when the last code from the review checkbox equals
 				// EVENT_RADIO_ACCEPTED; otherwise the reminder is shown and the wait repeats. The
 				// printed-copy checkbox (ID 14) is never checked.
-				if (inkabled == (byte)(EventCode.EVENT_RADIO_ACCEPTED) )
+				if (reviewCode == (byte)EventCode.EVENT_RADIO_ACCEPTED)
 				{
 					break;
 				}
 
-				setCBGImageButton.BgColor = bgColor;
-				setCBGImageButton.Text = prompt2;
-				setCBGImageButton.WidgetID = 16;
-				setCBGImageButton.WidgetType = WidgetType.Text;
-				setCBGImageButton.FontID = 13;
-				setCBGImageButton.FgColor.Red   = 255;
-				setCBGImageButton.FgColor.Green = 255;
-				setCBGImageButton.FgColor.Blue  = 255;
-				setCBGImageButton.FgColor.Alpha = 255;
-				setCBGImageButton.Effect = WidgetEffect.Link;
-				setCBGImageButton.Left = 50; 
-				setCBGImageButton.Top = 130; 
-				setCBGImageButton.Width = 400; 
-				setCBGImageButton.Height = 70;
+				reminderWidget.BgColor = bgColor;
+				reminderWidget.Text = prompt2;
+				reminderWidget.WidgetID = 16;
+				reminderWidget.WidgetType = WidgetType.Text;
+				reminderWidget.FontID = 13;
+				reminderWidget.FgColor.Red   = 255;
+				reminderWidget.FgColor.Green = 255;
+				reminderWidget.FgColor.Blue  = 255;
+				reminderWidget.FgColor.Alpha = 255;
+				reminderWidget.Effect = WidgetEffect.Link;
+				reminderWidget.Left = 50; 
+				reminderWidget.Top = 130; 
+				reminderWidget.Width = 400; 
+				reminderWidget.Height = 70;
 
 				m_WaitingForWidgetEvent = true;
-				vis.Widgets.CreateWidget(setCBGImageButton);
+				vis.Widgets.CreateWidget(reminderWidget);
 				// The wait also ends on EVENT_WIDGET_NOT_FOUND, and the result is not checked.
-				WaitForWidgetEvent(setCBGImageButton.WidgetID, EventCode.EVENT_TEXT_ACCEPTED, EventCode.EVENT_WIDGET_NOT_FOUND);
+				WaitForWidgetEvent(reminderWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED, EventCode.EVENT_WIDGET_NOT_FOUND);
 			} // While Loop
 
 			rv = true;
@@ -1045,8 +1045,8 @@ namespace ePad_VisionDemo
 			// disable ink trails
 			InkRegion inkRegion = vis.SignaturePad.InkRegion;
 			inkRegion.Enabled = false;
-			byte myret;
-			byte accept = 0;
+			byte acceptCode;
+			byte declineCode = 0;
 			
 			vis.SignaturePad.InkRegion = inkRegion;
 
@@ -1142,8 +1142,8 @@ namespace ePad_VisionDemo
 			vis.Widgets.CreateWidget(declineWidget);
 			WaitForWidgetEvent(declineWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
-			accept = 0;
-			myret = 0;
+			declineCode = 0;
+			acceptCode = 0;
 			do
 			{
 				m_WaitingForWidgetEvent = true;
@@ -1158,12 +1158,12 @@ namespace ePad_VisionDemo
 						{
 							// Accept and decline store their raw event codes; the loop ends on the
 							// first nonzero code from either button.
-							myret = (byte) fnc.m_ecode;
+							acceptCode = (byte) fnc.m_ecode;
 							break;
 						}
 						else if (fnc.m_wid == declineWidget.WidgetID)
 						{
-							accept = (byte) fnc.m_ecode;
+							declineCode = (byte) fnc.m_ecode;
 							break;
 						}
 					
@@ -1173,10 +1173,10 @@ namespace ePad_VisionDemo
 					return ret;
 				Win32.ResetEvent(m_hWidgetFeedback);
 			}
-			while (accept == 0 && myret == 0);
+			while (declineCode == 0 && acceptCode == 0);
 
 			// we've accepted
-			if (myret == 5)
+			if (acceptCode == 5)
 			{ 
 				rv = 1;
 			}
@@ -1205,7 +1205,7 @@ namespace ePad_VisionDemo
 			// disable ink trails
 			InkRegion inkRegion = vis.SignaturePad.InkRegion;
 			inkRegion.Enabled = false;
-			byte clear;
+			byte okCode;
 			byte cancel;
 			vis.SignaturePad.InkRegion = inkRegion;
 
@@ -1327,7 +1327,7 @@ namespace ePad_VisionDemo
 			vis.Widgets.CreateWidget(okWidget);
 			WaitForWidgetEvent(okWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED);
 
-			clear = 0;
+			okCode = 0;
 			cancel = 0;
 
 			// show inking region
@@ -1362,11 +1362,10 @@ namespace ePad_VisionDemo
 
 						fnc = (eventData) eventQ.Dequeue();
 
-						// Only an EVENT_BUTTON_ACCEPTED on OK ends the loop as accepted; the code
-						// is stored in clear, which despite its name records OK.
+						// Only an EVENT_BUTTON_ACCEPTED on OK ends the loop as accepted.
 						if (fnc.m_wid == okWidget.WidgetID && fnc.m_ecode == EventCode.EVENT_BUTTON_ACCEPTED)
 						{
-							clear = (byte) fnc.m_ecode;
+							okCode = (byte) fnc.m_ecode;
 							break;
 						}
 						else if (fnc.m_wid == clearWidget.WidgetID)
@@ -1386,7 +1385,7 @@ namespace ePad_VisionDemo
 				Win32.ResetEvent(m_hWidgetFeedback);
 
 			}
-			while (clear == 0 && cancel == 0);
+			while (okCode == 0 && cancel == 0);
 
 			// Only a cancel code of 5 rejects; any other cancel code still returns true.
 			if (cancel == 5)
