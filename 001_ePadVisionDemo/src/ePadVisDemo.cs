@@ -807,8 +807,6 @@ namespace ePad_VisionDemo
 			string chkbox2txt= "I have reviewed the agreement in its entirety.";
 			string chkbox1txt="I requested an optional printed copy of the agreement.";
 
-			bool rv=false;
-	
 			if ( !bPinPad )
 			{
 				m_WaitingForWidgetEvent = true;
@@ -1016,8 +1014,7 @@ namespace ePad_VisionDemo
 				WaitForWidgetEvent(reminderWidget.WidgetID, EventCode.EVENT_TEXT_ACCEPTED, EventCode.EVENT_WIDGET_NOT_FOUND);
 			} // While Loop
 
-			rv = true;
-			return rv;
+			return true;
 		}
 		
 		
@@ -1176,7 +1173,7 @@ namespace ePad_VisionDemo
 			while (declineCode == 0 && acceptCode == 0);
 
 			// we've accepted
-			if (acceptCode == 5)
+			if (acceptCode == (byte)EventCode.EVENT_BUTTON_ACCEPTED)
 			{ 
 				rv = 1;
 			}
@@ -1387,8 +1384,8 @@ namespace ePad_VisionDemo
 			}
 			while (okCode == 0 && cancel == 0);
 
-			// Only a cancel code of 5 rejects; any other cancel code still returns true.
-			if (cancel == 5)
+			// Only EVENT_BUTTON_ACCEPTED from Cancel rejects; any other cancel code still returns true.
+			if (cancel == (byte)EventCode.EVENT_BUTTON_ACCEPTED)
 				accept = false;
 			vis.SignaturePad.EnableCustomizedBackgroundImage = false;
 			return accept;
