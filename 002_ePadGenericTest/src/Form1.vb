@@ -228,7 +228,7 @@ Public Class Form1
 
         If g_useVision = True Then
             xRange = vis.PadInfo.SignAreaWidthInInch
-            yRange = vis.PadInfo.signAreaHeightInInch
+            yRange = vis.PadInfo.SignAreaHeightInInch
         Else
             xRange = AxGIIEPad1.ConnGetPhysicalX()
             yRange = AxGIIEPad1.ConnGetPhysicalY()
@@ -261,7 +261,7 @@ Public Class Form1
 
     Private Sub ClickFor_cmdOpenDevice()
         Dim stat As Boolean = False
-        Dim iRearr As Int32
+        Dim iResult As Int32
 
         ' This routine has three states. With both flags set it closes everything. With only
         ' g_fConnected it opens the chosen device. With neither it opens the chosen provider and
@@ -302,8 +302,8 @@ Public Class Form1
 
             ' The exclusive-open parameter is sent only when g_sOpenVal is "1"; Form_Load sets "0"
             ' and reset sets "2".
-            If Equals(g_sOpenVal, "1") Then
-                iRearr = AxGIIEPad1.SetDebugParam(g_sExclusiveCmd, g_sOpenVal)
+            If g_sOpenVal = "1" Then
+                iResult = AxGIIEPad1.SetDebugParam(g_sExclusiveCmd, g_sOpenVal)
             End If
 
             Dim dx As Integer = Me.cmbDeviceNum.SelectedIndex
@@ -329,8 +329,8 @@ Public Class Form1
                     g_fOpened = True
                     Me.cmbDeviceList.Enabled = False
                     Me.cmdOpenDevice.Text = "---"
-                    Dim strInfo As String = "Device is " + Convert.ToString(Math.Round(vis.PadInfo.SignAreaWidthInInch, 2)).ToString + " inches by "
-                    strInfo = (strInfo + Convert.ToString(Math.Round(vis.PadInfo.signAreaHeightInInch, 2))) + " inches"
+                    Dim strInfo As String = "Device is " + Convert.ToString(Math.Round(vis.PadInfo.SignAreaWidthInInch, 2)) + " inches by "
+                    strInfo = (strInfo + Convert.ToString(Math.Round(vis.PadInfo.SignAreaHeightInInch, 2))) + " inches"
                     Me.lblInfo.Text = strInfo
                     ResizePictureBox()
                     Me.cmbDeviceNum.Enabled = False
@@ -355,7 +355,7 @@ Public Class Form1
                     g_fOpened = True
                     Me.cmbDeviceList.Enabled = False
                     Me.cmdOpenDevice.Text = "---"
-                    Dim strInfo As String = "Device is " + Convert.ToString(Math.Round(AxGIIEPad1.ConnGetPhysicalX, 2)).ToString + " inches by "
+                    Dim strInfo As String = "Device is " + Convert.ToString(Math.Round(AxGIIEPad1.ConnGetPhysicalX, 2)) + " inches by "
                     strInfo = (strInfo + Convert.ToString(Math.Round(AxGIIEPad1.ConnGetPhysicalY, 2))) + " inches"
                     Me.lblInfo.Text = strInfo
 
@@ -376,7 +376,7 @@ Public Class Form1
                     g_ePadVision = vis
                 End If
 
-                Dim cx As Int32 = DirectCast(vis, Interlink.ePad.ePadCore.ePadCore).DeviceCount
+                Dim cx As Int32 = vis.DeviceCount
                 Me.cmbDeviceNum.Items.Clear()
                 Dim jx As Int64
                 For jx = 0 To cx - 1
